@@ -31,8 +31,8 @@ Public Class CalculatorTests
                          "BminusVKOCommentEng", "BminusVKOCommentRus", "NoDataErrorMessageEng", "NoDataErrorMessageRus", "FailureNeg", "FailurePos"}
             Context.SerieValues.Add(Key, Key)
         Next
-        For Each Limit In {("CtMin_Res1", 15), ("CtMax_Res1", 35), ("CtMin_Res2", 15), ("CtMax_Res2", 35),
-                           ("CtKplus_Res1", 30), ("CtKplus_Res2", 30), ("CtBKPlus", 30), ("CtVKO", 30)}
+        For Each Limit In {("CtMin_Res1", 15), ("CtMax_Res1", 35), ("CtMin_Res2", 16), ("CtMax_Res2", 36),
+                           ("CtKplus_Res1", 30), ("CtKplus_Res2", 32), ("CtBKPlus", 30), ("CtVKO", 30)}
             Context.SerieValues.Add(Limit.Item1, CDbl(Limit.Item2))
         Next
         For Each MeasuredValues In {Context.SourceMeasuredValues, Context.ProcessedMeasuredValues, Context.FilteredMeasuredValues}
@@ -101,7 +101,7 @@ Public Class CalculatorTests
 
     <Fact>
     Public Sub SampleCtOutsideItsRangeIsControversial()
-        Dim Run = Calculate(GoodControls(), Measure(35, 25, 36), Measure(15, 25, 14))
+        Dim Run = Calculate(GoodControls(), Measure(35, 25, 37), Measure(15, 25, 15))
 
         AssertResult("Positive", False, Nothing, Run.SamplesResults(0), "Res1")
         AssertResult("Controversial", False, "SampleReorderComment", Run.SamplesResults(0), "Res2")
@@ -153,11 +153,13 @@ Public Class CalculatorTests
     <Fact>
     Public Sub PositiveControlOverItsLimitFailsTheRun()
         Dim Controls = GoodControls()
+        Controls("Kplus1") = Measure(31, 25, 0)
         Controls("Kplus2") = Measure(0, 25, 31)
-        Controls("BKplus") = Measure(30, 25, 0)
+        Controls("BKplus") = Measure(30, 25, 31)
         Dim Run = Calculate(Controls)
 
-        AssertResult("Failure", True, Nothing, Control(Run, "Kplus2"), "Res2")
+        AssertResult("Failure", True, Nothing, Control(Run, "Kplus1"), "Res1")
+        AssertResult("Ok", False, Nothing, Control(Run, "Kplus2"), "Res2")
         AssertResult("Ok", False, Nothing, Control(Run, "BKplus"), "Res1")
         AssertResult("Failure", True, Nothing, Control(Run, "BKplus"), "Res2")
         Assert.False(Run.RunStatus)
